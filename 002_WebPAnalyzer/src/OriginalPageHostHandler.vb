@@ -1,0 +1,68 @@
+Imports Electrichromium
+Imports Xilium.CefGlue
+
+Public Class OriginalPageHostHandler
+    Implements IElectriChromium
+
+    Public Sub BrowserMouseDown() Implements IElectriChromium.BrowserMouseDown
+    End Sub
+
+    Public Sub consoleMessage(msg As String) Implements IElectriChromium.consoleMessage
+
+    End Sub
+
+    Public Function GetAuthCredentials(browser As CefBrowser, frame As CefFrame, isProxy As Boolean, host As String, port As Integer, realm As String, scheme As String, callback As CefAuthCallback) As Boolean Implements IElectriChromium.GetAuthCredentials
+        Return False
+    End Function
+
+    Public Function GetResourceHandler(browser As CefBrowser, frame As CefFrame, request As CefRequest) As CefResourceHandler Implements IElectriChromium.GetResourceHandler
+        Return Nothing
+    End Function
+
+    Public Function GetSettings() As CefBrowserSettings Implements IElectriChromium.GetSettings
+        Dim rv As New CefBrowserSettings
+        rv.PageCache = CefState.Disabled
+        rv.AuthorAndUserStyles = CefState.Enabled
+        rv.ApplicationCache = CefState.Enabled
+        rv.WebSecurity = CefState.Disabled
+        rv.UniversalAccessFromFileUrls = CefState.Enabled
+        rv.FileAccessFromFileUrls = CefState.Enabled
+        rv.Java = CefState.Disabled
+        rv.RemoteFonts = CefState.Enabled
+        rv.TextAreaResize = CefState.Disabled
+        rv.WebGL = CefState.Enabled
+        rv.Plugins = CefState.Enabled
+        rv.UserStyleSheetLocation = "data:text/css;charset=utf-8;base64," + modTestAppGlobals.EncodeTo64(modTestAppGlobals.GetUserStyles())
+
+
+        Return rv
+    End Function
+
+    Public Function OnBeforeResourceLoad(browser As CefBrowser, frame As CefFrame, request As CefRequest, ByRef handleLoad As Boolean, ByRef cancelLoad As Boolean) As Boolean Implements IElectriChromium.OnBeforeResourceLoad
+        Return False
+    End Function
+
+    Public Sub OnKeyEvent(browser As CefBrowser, keyEvent As CefKeyEvent, osEvent As IntPtr) Implements IElectriChromium.OnKeyEvent
+    End Sub
+
+    Public Sub OnLoadEnd(browser As CefBrowser, frame As CefFrame, httpStatusCode As Integer) Implements IElectriChromium.OnLoadEnd
+    End Sub
+
+    Public Sub OnLoadError(browser As CefBrowser, frame As CefFrame, errorCode As CefErrorCode, errorText As String, failedUrl As String) Implements IElectriChromium.OnLoadError
+    End Sub
+
+    Public Sub OnLoadStart(browser As CefBrowser, frame As CefFrame) Implements IElectriChromium.OnLoadStart
+    End Sub
+
+    Public Sub RegisterCustomSchemes() Implements IElectriChromium.RegisterCustomSchemes
+    End Sub
+
+    Public Sub ShowContextMenu(x As Integer, y As Integer) Implements IElectriChromium.ShowContextMenu
+    End Sub
+
+    Public Sub V8ContextCreated() Implements IElectriChromium.V8ContextCreated
+    End Sub
+
+    Public Sub OnAddressChange(browser As CefBrowser, frame As CefFrame, url As String) Implements IElectriChromium.OnAddressChange
+    End Sub
+End Class
