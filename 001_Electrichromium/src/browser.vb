@@ -106,7 +106,7 @@ Partial Public Class PlumBrowser
 
 		_cefBrowserWindowHandle = browser.GetHost().GetWindowHandle()
 
-		safeSubclass()
+		If _cefBrowserWindowHandle <> IntPtr.Zero Then safeSubclass()
 
 		modGlobals.addControl(browser, Me)
 
@@ -416,7 +416,7 @@ Partial Public Class PlumBrowser
 		Return sets
 	End Function
 
-	Public ReadOnly Property url As String Implements IElectriChromium.url
+	Public ReadOnly Property url As String
 		Get
 			If _cefBroswer IsNot Nothing Then
 				Return _cefBroswer.GetMainFrame().Url
