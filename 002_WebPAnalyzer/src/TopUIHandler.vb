@@ -63,6 +63,9 @@ Public Class TopUIHandler
     Public Sub V8ContextCreated() Implements IElectriChromium.V8ContextCreated
     End Sub
 
+    Public Sub OnAddressChange(browser As CefBrowser, frame As CefFrame, url As String) Implements IElectriChromium.OnAddressChange
+    End Sub
+
     Public Sub consoleMessage(ByVal msg As String) Implements IElectriChromium.consoleMessage
         Dim mainForm As frmMain = My.Application.OpenForms("frmMain")
         Try
