@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports Electrichromium
 Imports Xilium.CefGlue
 
@@ -66,11 +65,7 @@ Public Class PlumBrowserTests
         Dim host As New RecordingHost()
         Dim browser As PlumBrowser = Show(host)
 
-        Dim expected As Point = OnUi(Function()
-                                         Dim onMouseClick As MethodInfo = GetType(Control).GetMethod("OnMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                         onMouseClick.Invoke(browser, {New MouseEventArgs(MouseButtons.Right, 1, 10, 20, 0)})
-                                         Return browser.PointToScreen(New Point(10, 20))
-                                     End Function)
+        Dim expected As Point = RightClick(browser, 10, 20)
 
         Assert.True(host.HasHeard("context menu " & expected.X & "," & expected.Y))
     End Sub

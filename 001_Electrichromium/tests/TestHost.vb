@@ -74,6 +74,15 @@ Public Module TestHost
         Return True
     End Function
 
+    ''' <summary>Clicks the right button at x, y on control, on the UI thread; returns that point on the screen.</summary>
+    Public Function RightClick(control As Control, x As Integer, y As Integer) As Point
+        Return OnUi(Function()
+                        Dim onMouseClick As Reflection.MethodInfo = GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                        onMouseClick.Invoke(control, {New MouseEventArgs(MouseButtons.Right, 1, x, y, 0)})
+                        Return control.PointToScreen(New Point(x, y))
+                    End Function)
+    End Function
+
     ''' <summary>A port that nothing listens on.</summary>
     Public Function FreePort() As Integer
         Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
