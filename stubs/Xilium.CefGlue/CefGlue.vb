@@ -85,7 +85,7 @@ End Class
 
 Public Enum CefNavigationType
     ' The stand-in's loads all come from LoadUrl.
-    Other = 5
+    Other
 End Enum
 
 Public Enum CefState
