@@ -24,13 +24,13 @@ Public Class WebPPageHandler
     ''' had or converted, gets Nothing, and the engine then loads it itself.
     ''' </summary>
     Public Function GetResourceHandler(browser As CefBrowser, frame As CefFrame, request As CefRequest) As CefResourceHandler Implements IElectriChromium.GetResourceHandler
-        Dim extension As String = System.IO.Path.GetExtension(New Uri(request.Url).AbsolutePath).ToLower()
-        If extension = ".jpeg" Then extension = ".jpg"
-        If extension <> ".png" AndAlso extension <> ".jpg" Then
-            Return Nothing
-        End If
-
         Try
+            Dim extension As String = System.IO.Path.GetExtension(New Uri(request.Url).AbsolutePath).ToLower()
+            If extension = ".jpeg" Then extension = ".jpg"
+            If extension <> ".png" AndAlso extension <> ".jpg" Then
+                Return Nothing
+            End If
+
             Dim baseName As String = System.IO.Path.Combine(getScratchDirectory(), Guid.NewGuid().ToString("N"))
             Dim asset As New AssetInfo
             asset.originalURL = request.Url

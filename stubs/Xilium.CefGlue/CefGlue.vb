@@ -27,6 +27,7 @@ Public NotInheritable Class CefRuntime
     End Function
 
     Friend Shared Function FindSchemeHandlerFactory(url As String) As CefSchemeHandlerFactory
+        If Not url.Contains(":") Then Return Nothing
         Dim scheme As String = url.Split(":"c)(0).ToLower()
         Dim domain As String = url.Substring(scheme.Length + 1).TrimStart("/"c).Split("/"c, "?"c, "#"c)(0).ToLower()
         Dim factory As CefSchemeHandlerFactory = Nothing
