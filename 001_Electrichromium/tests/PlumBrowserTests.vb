@@ -71,6 +71,16 @@ Public Class PlumBrowserTests
     End Sub
 
     <Fact>
+    Public Sub AKeyPressedOnTheBrowserReachesTheHostOnTheUiThread()
+        Dim host As New RecordingHost()
+        Dim browser As PlumBrowser = Show(host)
+
+        PressKey(browser, Keys.A)
+
+        Assert.True(host.HasHeard("key"))
+    End Sub
+
+    <Fact>
     Public Sub TheBrowserIsRegisteredUnderItsIdentifierUntilItsHandleIsDestroyed()
         Dim host As New RecordingHost()
         Dim browser As PlumBrowser = Show(host, Hello)

@@ -73,6 +73,7 @@ Public Class RecordingHost
     End Sub
 
     Public Sub OnKeyEvent(browser As CefBrowser, keyEvent As CefKeyEvent, osEvent As IntPtr) Implements IElectriChromium.OnKeyEvent
+        Hear("key")
     End Sub
 
     Public Sub RegisterCustomSchemes() Implements IElectriChromium.RegisterCustomSchemes

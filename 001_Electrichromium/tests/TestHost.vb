@@ -83,6 +83,14 @@ Public Module TestHost
                     End Function)
     End Function
 
+    ''' <summary>Presses key on control, on the UI thread.</summary>
+    Public Sub PressKey(control As Control, key As Keys)
+        OnUi(Sub()
+                 Dim onKeyDown As Reflection.MethodInfo = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                 onKeyDown.Invoke(control, {New KeyEventArgs(key)})
+             End Sub)
+    End Sub
+
     ''' <summary>A port that nothing listens on.</summary>
     Public Function FreePort() As Integer
         Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)

@@ -139,7 +139,8 @@ Public NotInheritable Class CefBrowserHost
 
     ''' <summary>
     ''' Makes a browser on the engine thread, calls OnAfterCreated and loads url unless it is empty.
-    ''' A right-button click on the window given to SetAsChild goes to the context-menu handler.
+    ''' A right-button click on the window given to SetAsChild goes to the context-menu handler, and
+    ''' a key pressed on it to the keyboard handler.
     ''' </summary>
     Public Shared Sub CreateBrowser(windowInfo As CefWindowInfo, client As CefClient, settings As CefBrowserSettings, url As String)
         Dim browser As New CefBrowser(client)
@@ -148,6 +149,7 @@ Public NotInheritable Class CefBrowserHost
             AddHandler holder.MouseClick, Sub(sender As Object, e As MouseEventArgs)
                                               If e.Button = MouseButtons.Right Then Engine.Post(Sub() Engine.ContextMenu(browser, e.X, e.Y))
                                           End Sub
+            AddHandler holder.KeyDown, Sub(sender As Object, e As KeyEventArgs) Engine.Post(Sub() Engine.Key(browser))
         End If
         Engine.Post(Sub()
                         Engine.Browsers.Add(browser)
@@ -359,7 +361,10 @@ Public MustInherit Class CefDisplayHandler
     End Function
 End Class
 
-''' <summary>The stand-in has no keyboard of its own and never calls these.</summary>
+''' <summary>
+''' A key pressed on the window given to SetAsChild goes to OnPreKeyEvent, then to OnKeyEvent unless
+''' OnPreKeyEvent returned True; the stand-in has no OS event to hand on.
+''' </summary>
 Public MustInherit Class CefKeyboardHandler
     Protected Friend Overridable Function OnPreKeyEvent(browser As CefBrowser, keyEvent As CefKeyEvent, os_event As IntPtr, ByRef isKeyboardShortcut As Boolean) As Boolean
         Return False

@@ -86,6 +86,14 @@ Friend Module Engine
         If menu IsNot Nothing Then menu.OnBeforeContextMenu(browser, browser.GetMainFrame(), New CefContextMenuParams(x, y), New CefMenuModel())
     End Sub
 
+    Friend Sub Key(browser As CefBrowser)
+        Dim keyboard As CefKeyboardHandler = browser.Client.GetKeyboardHandler()
+        If keyboard Is Nothing Then Return
+        Dim keyEvent As New CefKeyEvent()
+        Dim isKeyboardShortcut As Boolean
+        If Not keyboard.OnPreKeyEvent(browser, keyEvent, IntPtr.Zero, isKeyboardShortcut) Then keyboard.OnKeyEvent(browser, keyEvent, IntPtr.Zero)
+    End Sub
+
     ''' <summary>Loads url into frame and then the images of the document, calling the handlers as CEF does.</summary>
     Friend Sub Load(frame As CefFrame, url As String)
         Dim browser As CefBrowser = frame.Browser
