@@ -11,6 +11,8 @@ Friend Module Engine
     Private ReadOnly _work As New BlockingCollection(Of Action)
     Private _thread As Thread
     Private _reader As Thread
+    ''' <summary>The environment variable set by the process whose stand-in reads the typed lines.</summary>
+    Private Const ReaderMark As String = "CEF_STAND_IN_READS_INPUT"
     ''' <summary>Every browser made so far; touched only on the engine thread.</summary>
     Friend ReadOnly Browsers As New List(Of CefBrowser)
 
@@ -54,10 +56,12 @@ Friend Module Engine
 
     ''' <summary>
     ''' Reads "&lt;page URL&gt; &lt;message&gt;" lines from standard input, each one a console message of
-    ''' the pages that show that URL, until the input ends.
+    ''' the pages that show that URL, until the input ends. Only the first process of a family reads
+    ''' them: it marks its environment, which the processes that it starts inherit.
     ''' </summary>
     Friend Sub StartConsoleReader()
-        If _reader IsNot Nothing Then Return
+        If _reader IsNot Nothing OrElse Environment.GetEnvironmentVariable(ReaderMark) IsNot Nothing Then Return
+        Environment.SetEnvironmentVariable(ReaderMark, "1")
         Dim input As TextReader = Console.In
         _reader = New Thread(Sub()
                                  Dim line As String = input.ReadLine()
