@@ -74,21 +74,22 @@ Public Module TestHost
         Return True
     End Function
 
+    ''' <summary>Raises an event of control as the control itself does, through its protected method onEvent (such as OnKeyDown).</summary>
+    Private Sub Raise(control As Control, onEvent As String, e As EventArgs)
+        GetType(Control).GetMethod(onEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {e})
+    End Sub
+
     ''' <summary>Clicks the right button at x, y on control, on the UI thread; returns that point on the screen.</summary>
     Public Function RightClick(control As Control, x As Integer, y As Integer) As Point
         Return OnUi(Function()
-                        Dim onMouseClick As Reflection.MethodInfo = GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                        onMouseClick.Invoke(control, {New MouseEventArgs(MouseButtons.Right, 1, x, y, 0)})
+                        Raise(control, "OnMouseClick", New MouseEventArgs(MouseButtons.Right, 1, x, y, 0))
                         Return control.PointToScreen(New Point(x, y))
                     End Function)
     End Function
 
     ''' <summary>Presses key on control, on the UI thread.</summary>
     Public Sub PressKey(control As Control, key As Keys)
-        OnUi(Sub()
-                 Dim onKeyDown As Reflection.MethodInfo = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                 onKeyDown.Invoke(control, {New KeyEventArgs(key)})
-             End Sub)
+        OnUi(Sub() Raise(control, "OnKeyDown", New KeyEventArgs(key)))
     End Sub
 
     ''' <summary>A port that nothing listens on.</summary>
