@@ -372,9 +372,9 @@ Partial Public Class PlumBrowser
 		sets.PageCache = CefState.Disabled
 		sets.AuthorAndUserStyles = CefState.Enabled
 		sets.ApplicationCache = CefState.Enabled
-		sets.WebSecurity = CefState.Disabled
-		sets.UniversalAccessFromFileUrls = CefState.Enabled
-		sets.FileAccessFromFileUrls = CefState.Enabled
+		sets.WebSecurity = CefState.Enabled
+		sets.UniversalAccessFromFileUrls = CefState.Disabled
+		sets.FileAccessFromFileUrls = CefState.Disabled
 		sets.Java = CefState.Disabled
 		sets.RemoteFonts = CefState.Enabled
 		sets.TextAreaResize = CefState.Disabled
@@ -403,9 +403,9 @@ Partial Public Class PlumBrowser
 		sets.PageCache = CefState.Disabled
 		sets.AuthorAndUserStyles = CefState.Enabled
 		sets.ApplicationCache = CefState.Enabled
-		sets.WebSecurity = CefState.Disabled
-		sets.UniversalAccessFromFileUrls = CefState.Enabled
-		sets.FileAccessFromFileUrls = CefState.Enabled
+		sets.WebSecurity = CefState.Enabled
+		sets.UniversalAccessFromFileUrls = CefState.Disabled
+		sets.FileAccessFromFileUrls = CefState.Disabled
 		sets.Java = CefState.Disabled
 		sets.RemoteFonts = CefState.Enabled
 		sets.TextAreaResize = CefState.Disabled

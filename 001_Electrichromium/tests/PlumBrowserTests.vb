@@ -114,6 +114,15 @@ Public Class PlumBrowserTests
     End Sub
 
     <Fact>
+    Public Sub AControlThatIsItsOwnHostKeepsTheSameOriginPolicyAndFileUrlsTheirOwn()
+        Dim created As CefBrowserSettings = Show(Nothing)._IElectriChromiumHost.GetSettings()
+
+        Assert.Equal(CefState.Enabled, created.WebSecurity)
+        Assert.Equal(CefState.Disabled, created.UniversalAccessFromFileUrls)
+        Assert.Equal(CefState.Disabled, created.FileAccessFromFileUrls)
+    End Sub
+
+    <Fact>
     Public Sub TheHostIsTheParentElseTheOneHandedOverElseTheControlItself()
         Dim parentHost As New RecordingHost()
         Dim handed As New RecordingHost()

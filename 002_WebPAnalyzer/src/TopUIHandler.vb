@@ -21,9 +21,9 @@ Public Class TopUIHandler
         rv.PageCache = CefState.Disabled
         rv.AuthorAndUserStyles = CefState.Enabled
         rv.ApplicationCache = CefState.Enabled
-        rv.WebSecurity = CefState.Disabled
-        rv.UniversalAccessFromFileUrls = CefState.Enabled
-        rv.FileAccessFromFileUrls = CefState.Enabled
+        rv.WebSecurity = CefState.Enabled
+        rv.UniversalAccessFromFileUrls = CefState.Disabled
+        rv.FileAccessFromFileUrls = CefState.Disabled
         rv.Java = CefState.Disabled
         rv.RemoteFonts = CefState.Enabled
         rv.TextAreaResize = CefState.Disabled

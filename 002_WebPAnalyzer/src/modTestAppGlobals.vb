@@ -59,9 +59,9 @@ Module modTestAppGlobals
         rv.PageCache = Xilium.CefGlue.CefState.Disabled
         rv.AuthorAndUserStyles = Xilium.CefGlue.CefState.Enabled
         rv.ApplicationCache = Xilium.CefGlue.CefState.Enabled
-        rv.WebSecurity = Xilium.CefGlue.CefState.Disabled
-        rv.UniversalAccessFromFileUrls = Xilium.CefGlue.CefState.Enabled
-        rv.FileAccessFromFileUrls = Xilium.CefGlue.CefState.Enabled
+        rv.WebSecurity = Xilium.CefGlue.CefState.Enabled
+        rv.UniversalAccessFromFileUrls = Xilium.CefGlue.CefState.Disabled
+        rv.FileAccessFromFileUrls = Xilium.CefGlue.CefState.Disabled
         rv.Java = Xilium.CefGlue.CefState.Disabled
         rv.RemoteFonts = Xilium.CefGlue.CefState.Enabled
         rv.TextAreaResize = Xilium.CefGlue.CefState.Disabled

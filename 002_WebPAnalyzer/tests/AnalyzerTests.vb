@@ -1,5 +1,6 @@
 Imports System.Text.RegularExpressions
 Imports Electrichromium
+Imports Xilium.CefGlue
 
 Public Class AnalyzerTests
     Private Const TopBar As String = "app://ui-top.html"
@@ -60,6 +61,16 @@ Public Class AnalyzerTests
 
         Assert.Contains("script app://ui-top.html: loadComplete();", Printed().Substring(start))
         Assert.DoesNotContain("results(", Printed().Substring(start))
+    End Sub
+
+    <Fact>
+    Public Sub EveryBrowserKeepsTheSameOriginPolicyAndFileUrlsTheirOwn()
+        For Each browser As PlumBrowser In {MainForm.BrowserTopUI, MainForm.BrowserHomeUI, MainForm.BrowserSettings, MainForm.BrowserAbout, MainForm.BrowserDetails, MainForm.BrowserWebP, MainForm.BrowserOriginalPage}
+            Dim created As CefBrowserSettings = browser._IElectriChromiumHost.GetSettings()
+            Assert.Equal(CefState.Enabled, created.WebSecurity)
+            Assert.Equal(CefState.Disabled, created.UniversalAccessFromFileUrls)
+            Assert.Equal(CefState.Disabled, created.FileAccessFromFileUrls)
+        Next
     End Sub
 
     <Fact>
