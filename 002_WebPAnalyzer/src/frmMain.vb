@@ -107,7 +107,7 @@ Public Class frmMain
         ' last recorded conversion, the load is treated as finished. With the 1000 ms interval
         ' this fires 5 to 6 seconds after the last conversion. Resetting lastConversion to 0 makes
         ' it fire only once per burst, and a value of 0 means no conversion is pending.
-        If Environment.TickCount - lastConversion > 5000 AndAlso lastConversion > 0 Then
+        If Environment.TickCount - lastConversion > 5000 AndAlso lastConversion <> 0 Then
             lastConversion = 0
             doLoadComplete()
         End If

@@ -64,6 +64,20 @@ Public Class AnalyzerTests
     End Sub
 
     <Fact>
+    Public Sub AConversionRecordedWhileTheTickCountIsNegativeIsReportedToo()
+        ' Past some 25 days of uptime the tick count is negative: the last conversion was 6 seconds
+        ' ago where it still is, else just before the count came round to 0.
+        Dim start As Integer = Printed().Length
+        OnUi(Sub()
+                 MainForm._loading = True
+                 lastConversion = Math.Min(-1, Environment.TickCount - 6000)
+                 MainForm.Timer1.Enabled = True
+             End Sub)
+
+        Assert.True(WaitFor(Function() Printed().IndexOf("script app://ui-top.html: loadComplete();", start) >= 0))
+    End Sub
+
+    <Fact>
     Public Sub EveryBrowserKeepsTheSameOriginPolicyAndFileUrlsTheirOwn()
         For Each browser As PlumBrowser In {MainForm.BrowserTopUI, MainForm.BrowserHomeUI, MainForm.BrowserSettings, MainForm.BrowserAbout, MainForm.BrowserDetails, MainForm.BrowserWebP, MainForm.BrowserOriginalPage}
             Dim created As CefBrowserSettings = browser._IElectriChromiumHost.GetSettings()
