@@ -152,7 +152,7 @@ Partial Public Class PlumBrowser
 			Return
 		End If
 
-		RemoveControl(_cefBroswer.Identifier)
+		If _cefBroswer IsNot Nothing Then RemoveControl(_cefBroswer.Identifier)
 
 	End Sub
 
@@ -320,7 +320,7 @@ Partial Public Class PlumBrowser
 	End Property
 
 	Public Sub Reload()
-		_cefBroswer.ReloadIgnoreCache()
+		If _cefBroswer IsNot Nothing Then _cefBroswer.ReloadIgnoreCache()
 	End Sub
 
 	Public Sub ExecuteJavaScript(ByVal script As String)

@@ -94,8 +94,7 @@ Module modGlobals
     ' Needs a stream that reports Length; a length beyond Integer.MaxValue throws here, and zero
     ' length gives an empty array.
     Dim length As Integer = System.Convert.ToInt32(stream.Length)
-    Dim bytes As Byte() = New Byte(length - 1) {}
-    stream.Read(bytes, 0, length)
+    Dim bytes As Byte() = New System.IO.BinaryReader(stream).ReadBytes(length)
     ' The stream is closed here, so the caller cannot reuse it.
     stream.Close()
     Return bytes

@@ -93,8 +93,8 @@ Module modGraphicTools
       destinationG.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
 
 
-      ' A Graphics cannot be drawn to while its HDC is held, so both handles are released before
-      ' the bitmap is returned.
+      ' A Graphics cannot be drawn to while its HDC is held, so both handles are released, and both
+      ' Graphics disposed, before the bitmap is returned.
       sourceDc = sourceGraphics.GetHdc()
       destinationDc = destinationG.GetHdc()
       ' Copies only the client area into the top-left of a bitmap sized to the whole control; a
@@ -104,9 +104,11 @@ Module modGraphicTools
 
 
       sourceGraphics.ReleaseHdc(sourceDc)
+      sourceGraphics.Dispose()
 
 
       destinationG.ReleaseHdc(destinationDc)
+      destinationG.Dispose()
 
 
       Return captureTo
