@@ -19,7 +19,7 @@ Public Class SettingsPageHandler
             Exit Sub
         End If
         If msg.ToLower.Contains("cmdline~") Then
-            Dim tokens As String() = Split(msg.ToLower, "~")
+            Dim tokens As String() = Split(msg, "~", 2)
             My.Settings.cmdline = tokens(1)
             Exit Sub
         End If

@@ -2,7 +2,7 @@ Imports Electrichromium
 Public Class frmMain
 
 
-    Public _debugger As Process
+    Public _debugger As New List(Of Process)
 
     Private Sub TestToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs)
         Dim existingForm As New frmMain
@@ -13,7 +13,7 @@ Public Class frmMain
 
         ' Starts another instance of this executable with the DevTools URL as its argument. The
         ' process is kept so that closing this form also closes its window.
-        _debugger = System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath & "\WebPAnalyzer.exe", Me.BrowserWebP.DevToolsURL())
+        _debugger.Add(System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath & "\WebPAnalyzer.exe", Me.BrowserWebP.DevToolsURL()))
 
     End Sub
 
@@ -36,16 +36,18 @@ Public Class frmMain
     End Sub
 
     Private Sub Form1_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
-        Try
+        For Each debugger As Process In _debugger
+            Try
 
-            ' CloseMainWindow can throw if the process has already exited, so errors are ignored
-            ' so that closing cannot fail.
-            If _debugger IsNot Nothing Then
-                _debugger.CloseMainWindow()
-            End If
-        Catch ex As Exception
+                ' CloseMainWindow can throw if the process has already exited, so errors are ignored
+                ' so that closing cannot fail.
+                If debugger IsNot Nothing Then
+                    debugger.CloseMainWindow()
+                End If
+            Catch ex As Exception
 
-        End Try
+            End Try
+        Next
     End Sub
 
     Private Sub ReloadToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
@@ -62,6 +64,7 @@ Public Class frmMain
 
         Dim bmp As Bitmap = Me.BrowserWebP.getScreenCapture
         bmp.Save(My.Application.Info.DirectoryPath & "\test.png", System.Drawing.Imaging.ImageFormat.Png)
+        bmp.Dispose()
 
     End Sub
 
@@ -70,7 +73,7 @@ Public Class frmMain
     End Sub
 
     Private Sub DebuggerTopToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
-        _debugger = System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath & "\WebPAnalyzer.exe", Me.BrowserTopUI.DevToolsURL())
+        _debugger.Add(System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath & "\WebPAnalyzer.exe", Me.BrowserTopUI.DevToolsURL()))
 
     End Sub
 

@@ -7,10 +7,9 @@ Module modTestAppGlobals
     Public Function GetStreamAsByteArray(stream As Stream) As Byte()
 
         Dim streamLength As Integer = Convert.ToInt32(stream.Length)
-        Dim fileData As Byte() = New Byte(streamLength - 1) {}
 
         ' Read the file into a byte array
-        stream.Read(fileData, 0, streamLength)
+        Dim fileData As Byte() = New BinaryReader(stream).ReadBytes(streamLength)
         stream.Close()
         Return fileData
 
