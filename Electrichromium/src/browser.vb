@@ -25,7 +25,7 @@ Partial Public Class PlumBrowser
 	Private _client As PlumClient
 	Private _windowInfo As CefWindowInfo
 	Private _settings As CefBrowserSettings
-	Private _cefBroswer As CefBrowser
+	Private _cefBrowser As CefBrowser
 	Private _cefBrowserWindowHandle As IntPtr
 	Private _url As String
 	Private _userStyles As String
@@ -33,12 +33,7 @@ Partial Public Class PlumBrowser
 	Public Event getIElectriChromiumHandler(ByRef handler As IElectriChromium)
 
 	Public Sub New()
-		_renderWindowHandle = IntPtr.Zero
-		_client = Nothing
-		_cefBroswer = Nothing
-		_cefBrowserWindowHandle = IntPtr.Zero
 		_url = ""
-		_IElectriChromiumHost = Nothing
 		' This call is required by the designer.
 		InitializeComponent()
 
@@ -102,7 +97,7 @@ Partial Public Class PlumBrowser
 			Return
 		End If
 
-		_cefBroswer = browser
+		_cefBrowser = browser
 
 		_cefBrowserWindowHandle = browser.GetHost().GetWindowHandle()
 
@@ -152,7 +147,7 @@ Partial Public Class PlumBrowser
 			Return
 		End If
 
-		If _cefBroswer IsNot Nothing Then RemoveControl(_cefBroswer.Identifier)
+		If _cefBrowser IsNot Nothing Then RemoveControl(_cefBrowser.Identifier)
 
 	End Sub
 
@@ -251,12 +246,11 @@ Partial Public Class PlumBrowser
 	Public Sub Navigate(ByVal url As String)
 		_url = url
 		Try
-			If _cefBroswer IsNot Nothing Then
-				_cefBroswer.GetMainFrame().LoadUrl(url)
+			If _cefBrowser IsNot Nothing Then
+				_cefBrowser.GetMainFrame().LoadUrl(url)
 			End If
 		Catch ex As Exception
 		End Try
-		Return
 
 	End Sub
 
@@ -312,20 +306,20 @@ Partial Public Class PlumBrowser
 
 	Public ReadOnly Property DevToolsURL As String
 		Get
-			If _cefBroswer IsNot Nothing Then
-				Return _cefBroswer.GetHost().GetDevToolsUrl(True)
+			If _cefBrowser IsNot Nothing Then
+				Return _cefBrowser.GetHost().GetDevToolsUrl(True)
 			End If
 			Return ""
 		End Get
 	End Property
 
 	Public Sub Reload()
-		If _cefBroswer IsNot Nothing Then _cefBroswer.ReloadIgnoreCache()
+		If _cefBrowser IsNot Nothing Then _cefBrowser.ReloadIgnoreCache()
 	End Sub
 
 	Public Sub ExecuteJavaScript(ByVal script As String)
 		Try
-			_cefBroswer.GetMainFrame().ExecuteJavaScript(script, "", 0)
+			_cefBrowser.GetMainFrame().ExecuteJavaScript(script, "", 0)
 		Catch ex As Exception
 		End Try
 	End Sub
@@ -418,8 +412,8 @@ Partial Public Class PlumBrowser
 
 	Public ReadOnly Property url As String
 		Get
-			If _cefBroswer IsNot Nothing Then
-				Return _cefBroswer.GetMainFrame().Url
+			If _cefBrowser IsNot Nothing Then
+				Return _cefBrowser.GetMainFrame().Url
 
 			End If
 			Return ""
@@ -480,14 +474,6 @@ Public Class PlumClient
 	Private _requestHandler As PlumRequestHandler
 
 	Public Sub New(ByVal ctl As PlumBrowser)
-		_userControl = Nothing
-		_lifeSpanHandler = Nothing
-		_contextMenuHandler = Nothing
-		_loadHandler = Nothing
-		_displayHandler = Nothing
-		_keyboardHandler = Nothing
-		_requestHandler = Nothing
-
 		_userControl = ctl
 		_lifeSpanHandler = New PlumLifeSpanHandler(_userControl)
 		_contextMenuHandler = New PlumContextMenuHandler(_userControl)

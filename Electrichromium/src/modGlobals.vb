@@ -21,7 +21,6 @@ Module modGlobals
       Catch ex As Exception
 
         gbRuntimeInitialized = False
-        Exit Sub
       End Try
     End If
   End Sub
@@ -30,8 +29,7 @@ Module modGlobals
     ' ASCII turns every non-ASCII character into "?", so only 7-bit text survives; "Hi" gives
     ' bytes 72,105 and then "SGk=".
     Dim toEncodeAsBytes As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(toEncode)
-    Dim returnValue As String = System.Convert.ToBase64String(toEncodeAsBytes)
-    Return returnValue
+    Return System.Convert.ToBase64String(toEncodeAsBytes)
   End Function
 
   Public Sub RemoveControl(ByVal browserIdentifier As Integer)

@@ -82,11 +82,10 @@ Module modGraphicTools
 
 
       sourceGraphics = web_view.CreateGraphics()
-      Dim bmp_size As New Size(deviceWidth, deviceHeight)
 
 
       ' Built from the control's Graphics so the bitmap takes the screen resolution.
-      captureTo = New Bitmap(bmp_size.Width, bmp_size.Height, sourceGraphics)
+      captureTo = New Bitmap(deviceWidth, deviceHeight, sourceGraphics)
       Dim destinationG As Graphics = Graphics.FromImage(captureTo)
       destinationG.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
       destinationG.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
