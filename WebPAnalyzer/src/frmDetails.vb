@@ -52,14 +52,11 @@ Public Class DetailsPageHandler
     Public Sub OnLoadEnd(browser As Xilium.CefGlue.CefBrowser, frame As Xilium.CefGlue.CefFrame, httpStatusCode As Integer) Implements Electrichromium.IElectriChromium.OnLoadEnd
         ' The script goes to the main frame, not to the frame that raised the event, so a finished
         ' subframe also triggers the call on the main page.
-        Dim frmMain As Xilium.CefGlue.CefFrame
-        frmMain = browser.GetMainFrame()
-
         ' Runs after every frame load, so the page's settings are reapplied each time it reloads.
         ' With quality 80, method 4 and cmdline -mt, the script is updateSettings(80,4,"-mt"). The
         ' numbers go in bare and cmdline goes in as a JavaScript string literal, so the page must
         ' define updateSettings before loading ends.
-        frmMain.ExecuteJavaScript("updateSettings(" + CStr(My.Settings.quality) + "," + CStr(My.Settings.method) + "," + New System.Web.Script.Serialization.JavaScriptSerializer().Serialize(If(My.Settings.cmdline, "")) + ");", "", 0)
+        browser.GetMainFrame().ExecuteJavaScript("updateSettings(" + CStr(My.Settings.quality) + "," + CStr(My.Settings.method) + "," + New System.Web.Script.Serialization.JavaScriptSerializer().Serialize(If(My.Settings.cmdline, "")) + ");", "", 0)
     End Sub
 
     Public Sub OnLoadError(browser As Xilium.CefGlue.CefBrowser, frame As Xilium.CefGlue.CefFrame, errorCode As Xilium.CefGlue.CefErrorCode, errorText As String, failedUrl As String) Implements Electrichromium.IElectriChromium.OnLoadError

@@ -5,8 +5,8 @@ Public Class frmMain
     Public _debugger As New List(Of Process)
 
     Private Sub TestToolStripMenuItem1_Click(sender As System.Object, e As System.EventArgs)
-        Dim existingForm As New frmMain
-        existingForm.Show()
+        Dim newForm As New frmMain
+        newForm.Show()
     End Sub
 
     Private Sub DebuggerToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
@@ -19,7 +19,7 @@ Public Class frmMain
 
     Public _loading As Boolean = False
 
-    Private Sub Form1_Activated(sender As Object, e As System.EventArgs) Handles MyBase.Activated
+    Private Sub frmMain_Activated(sender As Object, e As System.EventArgs) Handles MyBase.Activated
         ' The static flag limits this to the first activation. In show-original mode, the page is
         ' loaded here rather than in Load.
         Static _startedup As Boolean
@@ -35,7 +35,7 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub Form1_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub frmMain_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         For Each debugger As Process In _debugger
             Try
 
@@ -56,7 +56,7 @@ Public Class frmMain
         Me.BrowserWebP.Reload()
     End Sub
 
-    Private Sub BrowserWebPage_getIElectriChromiumHandler(ByRef handler As Electrichromium.IElectriChromium) Handles BrowserWebP.getIElectriChromiumHandler
+    Private Sub BrowserWebP_getIElectriChromiumHandler(ByRef handler As Electrichromium.IElectriChromium) Handles BrowserWebP.getIElectriChromiumHandler
         handler = New WebPPageHandler
     End Sub
 
@@ -68,7 +68,7 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub PlumBrowser1_getIElectriChromiumHandler(ByRef handler As Electrichromium.IElectriChromium) Handles BrowserTopUI.getIElectriChromiumHandler
+    Private Sub BrowserTopUI_getIElectriChromiumHandler(ByRef handler As Electrichromium.IElectriChromium) Handles BrowserTopUI.getIElectriChromiumHandler
         handler = New TopUIHandler
     End Sub
 
@@ -219,8 +219,8 @@ Public Class frmMain
                     Dim percentSavings As Double = 0
 
                     Dim res As String = ""
-                    Dim kbOriginal As Integer = 0
-                    Dim kbWebP As Integer = 0
+                    Dim pctSaved As Integer = 0
+                    Dim pctWebP As Integer = 0
 
                     ' Both totals must be non-zero, which also keeps the divisions below from
                     ' dividing by zero. With no assets, or all-zero sizes, the top UI gets no
@@ -228,15 +228,15 @@ Public Class frmMain
                     If totalOriginalFileSize <> 0 AndAlso totalWebPFileSize <> 0 Then
                         If totalWebPFileSize < totalOriginalFileSize Then
                             ' For example, original 200000 and WebP 150000 give (1 - 0.75) * 100 =
-                            ' 25%. kbOriginal then becomes 25 and kbWebP 75, so the two always sum
+                            ' 25%. pctSaved then becomes 25 and pctWebP 75, so the two always sum
                             ' to 100. When WebP is larger, both stay 0.
                             percentSavings = ((1 - (totalWebPFileSize / totalOriginalFileSize)) * 100)
                             res = "<span class='result' style='color:black'>Last Result: WebP compressed <b>" & c & "</b> asset" & IIf(c = 1, "", "s") & ", and saved <b>" & _
                         FormatNumber(totalSavings, 0) & "</b> bytes.  The image paylod size was reduced by <b>" & _
                         FormatNumber(percentSavings, 2) & "%</b>. <i class='sw'>(switches: " & gRecentSwitches & ")</i></span>"
 
-                            kbOriginal = CInt(percentSavings)
-                            kbWebP = 100 - kbOriginal
+                            pctSaved = CInt(percentSavings)
+                            pctWebP = 100 - pctSaved
 
                         ElseIf totalOriginalFileSize < totalWebPFileSize Then
                             percentSavings = ((totalWebPFileSize / totalOriginalFileSize) - 1) * 100
@@ -246,8 +246,8 @@ Public Class frmMain
                             res = "<span class='result' style='color:black'>Last Result: WebP did not save any bytes. (<i class='sw'>" & gRecentSwitches & "</i>)</span>"
                         End If
 
-                        getMainForm.BrowserTopUI.ExecuteJavaScript("results(" & c & "," & totalWebPFileSize & "," & totalOriginalFileSize & "," & kbOriginal & _
-                                                                   "," & kbWebP & ",""" & JsStringEscape(res) & """);")
+                        getMainForm.BrowserTopUI.ExecuteJavaScript("results(" & c & "," & totalWebPFileSize & "," & totalOriginalFileSize & "," & pctSaved & _
+                                                                   "," & pctWebP & ",""" & JsStringEscape(res) & """);")
                     End If
 
                 End If
