@@ -19,7 +19,6 @@ Public Class HomeUIHandler
             Process.Start("https://developers.google.com/speed/webp/?source=vendorsite")
             Exit Sub
         End If
-        Exit Sub
     End Sub
 
     Public Function GetAuthCredentials(browser As CefBrowser, frame As CefFrame, isProxy As Boolean, host As String, port As Integer, realm As String, scheme As String, callback As CefAuthCallback) As Boolean Implements IElectriChromium.GetAuthCredentials

@@ -42,9 +42,7 @@ Public Class SettingsPageHandler
     End Function
 
     Public Function GetSettings() As CefBrowserSettings Implements IElectriChromium.GetSettings
-        Dim rv As CefBrowserSettings = getDefaultCEFSettings()
-
-        Return rv
+        Return getDefaultCEFSettings()
     End Function
 
     Public Sub OnAddressChange(browser As CefBrowser, frame As CefFrame, url As String) Implements IElectriChromium.OnAddressChange

@@ -23,23 +23,18 @@ Module modTestAppGlobals
 
     Public Function EncodeTo64(toEncode As String) As String
         Dim toEncodeAsBytes As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(toEncode)
-        Dim returnValue As String = Convert.ToBase64String(toEncodeAsBytes)
-        Return returnValue
+        Return Convert.ToBase64String(toEncodeAsBytes)
     End Function
 
     Public Function readTextResource(resName As String) As String
-        Dim reader As String
         Dim assembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
         Using sr As New StreamReader(assembly.GetManifestResourceStream("WebPAnalyzer." & resName))
-            reader = sr.ReadToEnd()
+            Return sr.ReadToEnd()
         End Using
-
-        Return reader
     End Function
 
     Public Function getMainForm() As frmMain
-        Dim mainForm As frmMain = My.Application.OpenForms("frmMain")
-        Return mainForm
+        Return My.Application.OpenForms("frmMain")
     End Function
 
     Public gAssetManager As AssetManager = Nothing
@@ -47,9 +42,7 @@ Module modTestAppGlobals
     Public gShowOriginalMode As Boolean = False
     Public gShowOriginalURL As String = ""
     Public Function GetUserStyles() As String
-        Dim rv As String = "img {-webkit-user-drag: none;} a {-webkit-user-drag: none;} body {-webkit-user-select: none; -webkit-user-drag: none; cursor: default} "
-
-        Return rv
+        Return "img {-webkit-user-drag: none;} a {-webkit-user-drag: none;} body {-webkit-user-select: none; -webkit-user-drag: none; cursor: default} "
     End Function
 
     Public Function getDefaultCEFSettings() As Xilium.CefGlue.CefBrowserSettings
