@@ -70,24 +70,23 @@ Public Class TopUIHandler
         Dim mainForm As frmMain = My.Application.OpenForms("frmMain")
         Try
             If InStr(msg, "showpage~") <> 0 Then
-                Dim mainWin As frmMain = modTestAppGlobals.getMainForm()
                 Dim tokens As String() = Split(msg, "~")
                 Dim pageName As String = tokens(1)
                 Select Case pageName.ToLower
                     Case "about"
-                        mainWin.hideAllBrowsers()
-                        mainWin.BrowserAbout.Visible = True
-                        mainWin.BrowserAbout.BringToFront()
+                        mainForm.hideAllBrowsers()
+                        mainForm.BrowserAbout.Visible = True
+                        mainForm.BrowserAbout.BringToFront()
                     Case "webp"
-                        mainWin.hideAllBrowsers()
-                        mainWin.BrowserOriginalPage.SendToBack()
-                        mainWin.BrowserWebP.Visible = True
-                        mainWin.BrowserWebP.BringToFront()
+                        mainForm.hideAllBrowsers()
+                        mainForm.BrowserOriginalPage.SendToBack()
+                        mainForm.BrowserWebP.Visible = True
+                        mainForm.BrowserWebP.BringToFront()
                     Case "home"
-                        mainWin.hideAllBrowsers()
-                        mainWin.BrowserHomeUI.Visible = True
-                        mainWin.BrowserHomeUI.BringToFront()
-                        mainWin.BrowserHomeUI.Navigate("app://start.html")
+                        mainForm.hideAllBrowsers()
+                        mainForm.BrowserHomeUI.Visible = True
+                        mainForm.BrowserHomeUI.BringToFront()
+                        mainForm.BrowserHomeUI.Navigate("app://start.html")
 
                     Case "original"
                         If Len(modTestAppGlobals.getMainForm.BrowserWebP.url) Then
@@ -97,13 +96,13 @@ Public Class TopUIHandler
                             System.Diagnostics.Process.Start(psi)
                         End If
                     Case "settings"
-                        mainWin.hideAllBrowsers()
-                        mainWin.BrowserSettings.Visible = True
-                        mainWin.BrowserSettings.BringToFront()
+                        mainForm.hideAllBrowsers()
+                        mainForm.BrowserSettings.Visible = True
+                        mainForm.BrowserSettings.BringToFront()
                     Case "details"
-                        mainWin.hideAllBrowsers()
-                        mainWin.BrowserDetails.Visible = True
-                        mainWin.BrowserDetails.BringToFront()
+                        mainForm.hideAllBrowsers()
+                        mainForm.BrowserDetails.Visible = True
+                        mainForm.BrowserDetails.BringToFront()
 
                     Case "debugger-ui"
                         Process.Start(My.Application.Info.DirectoryPath & "\WebPAnalyzer.exe", mainForm.BrowserTopUI.DevToolsURL)
